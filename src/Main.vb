@@ -26,6 +26,11 @@ Module Main
     ''' </summary>
     Public Const PRWR As Int16 = 0 'Do not change its value
     Public Const PRRD As Int16 = 1 'Do not change its value
+    ''' <summary>
+    ''' PrON and PrOFF are a bit or line switched on (1) or off (0), such as FHDEN, SensEN and the fault line.
+    ''' </summary>
+    Public Const PrON As Int16 = 1
+    Public Const PrOFF As Int16 = 0
     Public Const PREAMPCSLOW As Int16 = 0
     Public Const PREAMPCSHIGH As Int16 = 2
 

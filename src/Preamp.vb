@@ -511,6 +511,20 @@ Public Class Preamp
         Dim ModID As String
     End Structure
 
+    ''' <summary>
+    ''' Registers each stress event with the host's stress parameters and keeps the ID the host
+    ''' hands back, with this preamp's ID as ModID.
+    ''' </summary>
+    Private Sub RegisterMyStressEvents(ByVal register As Boolean)
+        If Not register Then Exit Sub
+        For i As Integer = 0 To UBound(ExternalEventNames)
+            With ExternalEventNames(i)
+                .ModID = ID
+                .EventID = qst.CustomStressParameters.AddEvent(.EventName, .AvailList, .RestrictedChoice, .ModID)
+            End With
+        Next
+    End Sub
+
     Public Enum StressMode As Integer
         strStoreParams = 1
         strReStoreParams = 2

@@ -73,11 +73,12 @@ Public Class VCCTests : Implements PreampBaseNET.iPreampTest
             ICY = 0
             PDY = 0
             PCY = 0
+            VCCVoltMeter(Hdw, ICX, IDX, PCX, PDX)
 
             Call [test].colResults.Item(1).AddResult("Icc Total (mA)", ICX, i)
             Call [test].colResults.Item(1).AddResult("Iee Total (mA)", IDX, i)
             Call [test].colResults.Item(1).AddResult("Pcc Total (mW)", PCX, i)
-            Call [test].colResults.Item(1).AddResult("Pee Total (mW)", PDY, i)
+            Call [test].colResults.Item(1).AddResult("Pee Total (mW)", PDX, i)
 
             Call [test].colResults.Item(1).AddResult("Vcc Meter (mA)", ICY, i)
             Call [test].colResults.Item(1).AddResult("Vee Meter (mA)", IDY, i)

@@ -125,7 +125,8 @@ Namespace Quasi97
 
     ''' <summary>
     ''' Stands in for the operator at the tester: while an action runs, presses OK on each message
-    ''' box shown on this thread, after writing its text out and keeping it.
+    ''' box shown on this thread, after writing its text out and keeping it. It knows a message box
+    ''' by the text field of Mono's message box form, so it serves under Mono only.
     ''' </summary>
     Public Class MessageBoxOperator
         Public Shared Function Answer(ByVal action As Action) As List(Of String)

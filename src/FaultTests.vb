@@ -65,9 +65,9 @@ Public Class FaultTests
                 Hdw.OscSwitch = False
                 ' Read Preamp Fault Bit (Should be Set To 1)
                 RdReg = Hdw.PrFault
-                Pr.ClearFaultRegister()
                 ' Read L005H24 Fault Register
                 FltReg = HW.GetRegister(24)
+                Pr.ClearFaultRegister()
                 ' The read-mode register value is ORed with the write-mode value below, so "Fault
                 ' Register" holds every bit seen in either mode. For example, 0x04 Or 0x01 gives
                 ' 0x05.

@@ -416,12 +416,12 @@ Public Class Preamp
         End Get
         Set(ByVal Value As Single)
             Dim stIndex As Integer
-            ' Value must equal one of the eight table entries exactly. Its index, 0 to 7, becomes
+            ' The table entry nearest Value is the gain set and stored. Its index, 0 to 7, becomes
             ' the code in the top three bits of register 17, whose low four bits hold the head
             ' number.
-            stIndex = RDxRDyGainARR.FindIndex(Function(gain) gain = Value)
+            stIndex = RDxRDyGainARR.IndexOf(RDxRDyGainARR.OrderBy(Function(gain) Math.Abs(gain - Value)).First())
             pIO.SetRegBits(17, &HE0, stIndex)
-            mvarPreampRdxRdyGain = Value
+            mvarPreampRdxRdyGain = RDxRDyGainARR(stIndex)
         End Set
     End Property
 
@@ -889,14 +889,15 @@ Public Class Preamp
             If Value > Me.SensBiasMax Then Value = Me.SensBiasMax
             ' At or below 302.4 the code counts 4.1 steps from 40; above that it counts 6.19 steps
             ' from 60, and bit 6 of register 34 marks which. For example, 100 gives 14.6, code 15,
-            ' stored 101.5; 400 gives 54.9, code 55, stored 400.45.
+            ' stored 101.5; 400 gives 54.9, code 55, stored 400.45. The code stops at 63, the most
+            ' six bits hold, so 302.4 stores 298.3 and SensBiasMax 456.16 stores 449.97.
             If Value <= 302.4 Then
-                tmpVal = CShort((Value - Me.SensBiasMin) / Me.SensBiasInc)
+                tmpVal = Math.Min(CShort((Value - Me.SensBiasMin) / Me.SensBiasInc), 63S)
                 mvarSensBias = CSng(tmpVal * Me.SensBiasInc) + Me.SensBiasMin
 
                 pIO.SetRegBits(34, &H40, 0)
             Else
-                tmpVal = CShort((Value - PARA_R) / PARA_LO_INC)
+                tmpVal = Math.Min(CShort((Value - PARA_R) / PARA_LO_INC), 63S)
                 mvarSensBias = CSng(tmpVal * PARA_LO_INC + PARA_R)
 
                 pIO.SetRegBits(34, &H40, 1)

@@ -66,7 +66,7 @@ Public Class SensorTests
                 ' The enable is turned off and faults are cleared at the end of every cycle.
                 Pr.SensEN = 0
                 'Disable SENS-EN
-                RegIO.SetRegBits(42, &H10S, 1)
+                RegIO.SetRegBits(26, &H10S, 0)
                 Pr.ClearFaultRegister()
             Next
         Catch ex As Exception

@@ -90,6 +90,9 @@ Public Class PreampTests
         Plugin.PreampRdxRdyGain = 63.096
         Assert.Equal(&HE1, Reg(17))
         Assert.Equal(63.096F, Plugin.PreampRdxRdyGain)
+        Plugin.PreampRdxRdyGain = 10.5
+        Assert.Equal(&H61, Reg(17))
+        Assert.Equal(10.0F, Plugin.PreampRdxRdyGain)
     End Sub
 
     <Fact>
@@ -167,6 +170,10 @@ Public Class PreampTests
         Assert.Equal(&HF7, Reg(34))
         Assert.Equal(400.45, Plugin.SensBias, 4)
         Plugin.SensEN = 0
+        Plugin.SensBias = 302.4
+        Assert.Equal({&H3F, 298.3}, {Reg(34), Math.Round(Plugin.SensBias, 4)})
+        Plugin.SensBias = 500
+        Assert.Equal({&H7F, 449.97}, {Reg(34), Math.Round(Plugin.SensBias, 4)})
         Plugin.SensBias = 0
         Assert.Equal(0, Reg(34))
         Assert.Equal(40.0F, Plugin.SensBias)

@@ -171,9 +171,11 @@ Public Class PreampTests
         Assert.Equal(400.45, Plugin.SensBias, 4)
         Plugin.SensEN = 0
         Plugin.SensBias = 302.4
-        Assert.Equal({&H3F, 298.3}, {Reg(34), Math.Round(Plugin.SensBias, 4)})
+        Assert.Equal(&H3F, Reg(34))
+        Assert.Equal(298.3, Plugin.SensBias, 4)
         Plugin.SensBias = 500
-        Assert.Equal({&H7F, 449.97}, {Reg(34), Math.Round(Plugin.SensBias, 4)})
+        Assert.Equal(&H7F, Reg(34))
+        Assert.Equal(449.97, Plugin.SensBias, 4)
         Plugin.SensBias = 0
         Assert.Equal(0, Reg(34))
         Assert.Equal(40.0F, Plugin.SensBias)

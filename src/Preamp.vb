@@ -263,13 +263,11 @@ Public Class Preamp
     ''' <remarks></remarks>
     Public Overrides Sub PowerUp()
         Dim i As Short
-        Dim qst2 As Object = qst
         If Not MyBase.PowerUpValidateDTCard() Then
             ' When the card check fails, this handler vetoes every later start. PowerDown removes
             ' it only while daughterCardCheckFlag is False, so the flag and the handler must
             ' change together.
-            AddHandler CType(qst2, Quasi97.Application).QuasiParameters.StartStopDeviceTerminate, AddressOf StartStopDeviceTerminateCleanup
-            qst2 = Nothing
+            AddHandler CType(qst, Quasi97.Application).QuasiParameters.StartStopDeviceTerminate, AddressOf StartStopDeviceTerminateCleanup
             pIO.SetRegBits(23, &H1, 0)
             daughterCardCheckFlag = False
             MessageBox.Show("There was a problem configuring your daughter card. If the problem persists, contact Fabrikam Support.")
@@ -371,15 +369,13 @@ Public Class Preamp
     ''' </summary>
     ''' <remarks></remarks>
     Public Overrides Sub PowerDown()
-        Dim qst2 As Object = qst
         'Turn All Power OFF
         pIO.SetRegBits(39, &H1, 0)
 
         If daughterCardCheckFlag = False Then
             ' Pairs with the AddHandler in PowerUp, which runs only when the card check failed.
-            RemoveHandler CType(qst2, Quasi97.Application).QuasiParameters.StartStopDeviceTerminate, AddressOf StartStopDeviceTerminateCleanup
+            RemoveHandler CType(qst, Quasi97.Application).QuasiParameters.StartStopDeviceTerminate, AddressOf StartStopDeviceTerminateCleanup
         End If
-        qst2 = Nothing
     End Sub
 
     ''' <summary>
@@ -442,7 +438,7 @@ Public Class Preamp
                 ' = 1.33, so code 1 is written and 0.0975 is stored. ReadBiasMax 2.0025 gives code
                 ' 255, the top of register 21's 8 bits.
                 tmpVal = CShort((Value - ReadBiasMin) / ReadBiasRes)
-                mvarReadBias = CDbl(tmpVal * ReadBiasRes) + ReadBiasMin
+                mvarReadBias = tmpVal * ReadBiasRes + ReadBiasMin
             End If
             pIO.SetRegBits(21, &HFF, tmpVal)
             If (Pr.FeatureVector And &H1) Then
@@ -467,14 +463,13 @@ Public Class Preamp
                 ' 30.401 is stored. WriteCurrentMax 67.949 gives code 63, the largest value the
                 ' mask &H3F holds.
                 tmpVal = CShort((Value - WriteCurrentMin) / WriteCurrentRes)
-                mvarWriteCurrent = CDbl(tmpVal * WriteCurrentRes) + WriteCurrentMin
+                mvarWriteCurrent = tmpVal * WriteCurrentRes + WriteCurrentMin
             End If
             pIO.SetRegBits(18, &H3F, tmpVal)
         End Set
     End Property
 
     Public Overrides Sub PreampABHV(ByVal mode As Boolean)
-        Dim Ret As Short
         ' Preamp Fault Behavior
         If mode = True Then
             mvarPreampABHV = True
@@ -485,16 +480,14 @@ Public Class Preamp
             Else
                 pIO.SetRegBits(31, &H3F, 12)
             End If
-            Ret = 0
-            IdleMode(Ret)
+            IdleMode(0)
             pIO.SetRegBits(31, &H40, 0)
         Else
             mvarPreampABHV = False
             '* Disable A.B.H.V.
             pIO.SetRegBits(31, &H3F, 0)
             pIO.SetRegBits(31, &H40, 1)
-            Ret = 0
-            IdleMode(Ret)
+            IdleMode(0)
         End If
     End Sub
 
@@ -714,7 +707,7 @@ Public Class Preamp
                 ' FHDVMax 4.488 / 0.0176 = 255, so the full range fits in 8 bits. For example, 1.0
                 ' V gives 56.8, code 57, stored 1.0032 V.
                 tmpVal = CShort((Value - FHDVMin) / FHDVInc)
-                mvarWFHDV = CSng(tmpVal * FHDVInc) + FHDVMin
+                mvarWFHDV = tmpVal * FHDVInc + FHDVMin
             End If
             ' Clearing bit 0 of register 30 selects voltage control. WFHDP and RFHDP set that same
             ' bit and write the same registers 29 and 40, so whichever property was set last
@@ -740,7 +733,7 @@ Public Class Preamp
                 tmpVal = 0
             Else
                 tmpVal = CShort((Value - FHDVMin) / FHDVInc)
-                mvarRFHDV = CSng(tmpVal * FHDVInc) + FHDVMin
+                mvarRFHDV = tmpVal * FHDVInc + FHDVMin
             End If
             ' Register 40 is shared with RFHDP; see the register 30 note in WFHDV.
             pIO.SetRegBits(30, 1, 0)
@@ -785,7 +778,7 @@ Public Class Preamp
             ' use, and RFHDP writes the same bit.
             If value <= 102 Then
                 tmpVal = CShort((value - Me.FHDPMin) / Me.FHDPInc)
-                mvarWFHDP = CSng(tmpVal * Me.FHDPInc) + Me.FHDPMin
+                mvarWFHDP = tmpVal * Me.FHDPInc + Me.FHDPMin
                 'IC5_FHP1 =1 High Range
                 'IC5_FHP2 =0 Write Bias
                 pIO.SetRegBits(43, 4, 1) 'D2
@@ -819,7 +812,7 @@ Public Class Preamp
             ' range under any code WFHDP has already written.
             If value <= 102 Then
                 tmpVal = CShort((value - Me.FHDPMin) / Me.FHDPInc)
-                mvarRFHDP = CSng(tmpVal * Me.FHDPInc) + Me.FHDPMin
+                mvarRFHDP = tmpVal * Me.FHDPInc + Me.FHDPMin
                 'IC5_FHP1 =1 High Range
                 'IC5_FHP2 =0 Writer Bias
                 pIO.SetRegBits(43, 4, 1)
@@ -893,7 +886,7 @@ Public Class Preamp
             ' six bits hold, so 302.4 stores 298.3 and SensBiasMax 456.16 stores 449.97.
             If Value <= 302.4 Then
                 tmpVal = Math.Min(CShort((Value - Me.SensBiasMin) / Me.SensBiasInc), 63S)
-                mvarSensBias = CSng(tmpVal * Me.SensBiasInc) + Me.SensBiasMin
+                mvarSensBias = tmpVal * Me.SensBiasInc + Me.SensBiasMin
 
                 pIO.SetRegBits(34, &H40, 0)
             Else

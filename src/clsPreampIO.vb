@@ -86,14 +86,10 @@ Public Class clsPreampIO
         Dim ReceiveBits(7) As Short
         Dim SendBits(7) As Short
 
-        ' Register bit index
-        Dim result As Short
-
 
         '___________________________________READ_____________________
 
         'Send Register Address to be read
-        result = 0
         SendBits(0) = 1  'W/R 1 means Read 
         SendBits(1) = (Addr And &H10) \ &H10
         SendBits(2) = (Addr And &H20) \ &H20
@@ -107,20 +103,18 @@ Public Class clsPreampIO
         'Send Read Command
         IntrfExt.GetRegister(SendBits, ReceiveBits)
         Dim i As Int32
-        Dim tmp1 As Int32 = 0
-        Dim tmp2 As Int32 = 1
+        Dim regValue As Int32 = 0
+        Dim bitValue As Int32 = 1
 
-        'Concatenating the receiveBits(bit0,bit1,bit2,..., etc) to temp1 
+        'Concatenating the receiveBits(bit0,bit1,bit2,..., etc) to regValue 
         For i = 0 To UBound(ReceiveBits)
             ' ReceiveBits(0) is the least significant bit and any nonzero entry counts as 1, so
             ' 1,0,1,0,0,0,0,0 gives 5 and results stay within 0-255.
-            If ReceiveBits(i) Then tmp1 = tmp1 Or tmp2
-            tmp2 <<= 1
+            If ReceiveBits(i) Then regValue = regValue Or bitValue
+            bitValue <<= 1
         Next i
 
-        result = tmp1
-
-        Return CShort(result)
+        Return CShort(regValue)
 
     End Function
 

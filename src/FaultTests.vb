@@ -29,8 +29,8 @@ Public Class FaultTests
         Dim tmpFHDEN As Short
         Dim tmpSensBias As Single
         Dim tmpSensEN As Short
-        Dim HW As iPreampIO
-        HW = Pr.InterfaceObj
+        Dim RegIO As iPreampIO
+        RegIO = Pr.InterfaceObj
 
         Try
             ' Save values before starting test
@@ -47,7 +47,7 @@ Public Class FaultTests
                 Pr.Fault_BHV_Mode(1)
                 '________________________________________________________________________________ '
                 ' !!!!! The value of this L005 128, 4 should be read During Power Up !!!!! '
-                HW.SetRegBits(26, 255, 0)
+                RegIO.SetRegBits(26, 255, 0)
                 '________________________________________________________________________________ '
                 ' Clear Fault Bit In Register
                 Pr.ClearFaultRegister()
@@ -66,7 +66,7 @@ Public Class FaultTests
                 ' Read Preamp Fault Bit (Should be Set To 1)
                 RdReg = Hdw.PrFault
                 ' Read L005H24 Fault Register
-                FltReg = HW.GetRegister(24)
+                FltReg = RegIO.GetRegister(24)
                 Pr.ClearFaultRegister()
                 ' The read-mode register value is ORed with the write-mode value below, so "Fault
                 ' Register" holds every bit seen in either mode. For example, 0x04 Or 0x01 gives
@@ -84,7 +84,7 @@ Public Class FaultTests
                 Hdw.PrWrRdMode = PrWR
                 ' Write To Fault Bit And Check Results
                 RdReg = Hdw.PrFault
-                FltReg = HW.GetRegister(24)  ' =00xx
+                FltReg = RegIO.GetRegister(24)  ' =00xx
                 outRegister = outRegister Or FltReg
                 ' The write-mode check is the reverse of the read check: a set fault bit here
                 ' counts as a failure.
@@ -102,7 +102,7 @@ Public Class FaultTests
                 Hdw.PrWrRdMode = PrRD
             Next intLoopCnt
             ' Unlock Device
-            HW.SetRegBits(26, 255, 255)
+            RegIO.SetRegBits(26, 255, 255)
             Exit Sub
         Catch ex As Exception
             ExceptionHandler("Execute", ex, Me.ID)

@@ -21,13 +21,13 @@ Public Class IdentificationTests
         Dim intLoopCnt As Short
         Dim ChipID As Short
         Dim intChanCnt As Integer
-        Dim HW As iPreampIO
-        HW = Pr.InterfaceObj
+        Dim RegIO As iPreampIO
+        RegIO = Pr.InterfaceObj
         intChanCnt = -1
 
         For intLoopCnt = 1 To testobj.Cycles
             'read chip id
-            ChipID = HW.GetRegBits(16, 255)
+            ChipID = RegIO.GetRegBits(16, 255)
             testobj.colResults(1).AddResult("Chip ID (Hex)", Hex(ChipID), intLoopCnt)
 
             ' The match is on the text from Hex(), which is uppercase with no leading zeros. F5

@@ -25,8 +25,8 @@ Public Class RFHATest
         Dim intLoopCnt As Short
         Dim RFHDvVal As Single
         Dim FHDEN As Short
-        Dim HW As iPreampIO
-        HW = Pr.InterfaceObj
+        Dim RegIO As iPreampIO
+        RegIO = Pr.InterfaceObj
 
         Try
             ' Default voltage ranges
@@ -47,7 +47,7 @@ Public Class RFHATest
                 Hdw.PrWrRdMode = PrRD
                 ' Mask 63 covers the low six bits of register 31. Writing 8 turns on only bit 3 of
                 ' those six.
-                HW.SetRegBits(31, 63, 8)  '(6b'001000)
+                RegIO.SetRegBits(31, 63, 8)  '(6b'001000)
                 ' Allow relays to settle
                 Call gTimer.Wait(0.003)
                 ' Set the MUX channel for measurement

@@ -1,5 +1,4 @@
 Imports PreampBaseNET
-Imports Preamp = PreampBaseNET.iPreampIO
 Imports Microsoft.VisualBasic.ControlChars
 
 ''' <summary>
@@ -36,7 +35,7 @@ Public Class WriterResistance
     Dim lngVcc As Object
     Dim sngSteps As Single
     Dim intStopPolarity As Short
-    Dim Pre As PreampBaseNET.iPreampIO = Pr.InterfaceObj
+    Dim RegIO As PreampBaseNET.iPreampIO = Pr.InterfaceObj
     Try
       sngSteps = 1
       lngVcc = 0
@@ -49,21 +48,21 @@ Public Class WriterResistance
         ' Write out '0'
         qst.SynthBoardParameters.WriteStopPolarity = 0
         Hdw.PrWrRdMode = 0S
-        Pre.SetRegBits(31, 63, 3I)
+        RegIO.SetRegBits(31, 63, 3I)
         gTimer.Wait(0.003!)
-        Pre.SetRegBits(23, 8, 1I)
+        RegIO.SetRegBits(23, 8, 1I)
         gTimer.Wait(1.0#)
         ' sngSteps is 1 and lngVcc is 0, so this is the raw 8-bit register value, from 0 to 255.
-        lngResistance = (sngSteps * Pre.GetRegBits(27, 255)) - lngVcc
+        lngResistance = (sngSteps * RegIO.GetRegBits(27, 255)) - lngVcc
         ' A reading under 10 is retried with polarity 1, which is read from register 43 instead of
         ' 27.
         If lngResistance < 10 Then
           qst.SynthBoardParameters.WriteStopPolarity = 1
-          Pre.SetRegBits(31, 63, 3I)
+          RegIO.SetRegBits(31, 63, 3I)
           gTimer.Wait(0.003!)
-          Pre.SetRegBits(23, 8, 1I)
+          RegIO.SetRegBits(23, 8, 1I)
           gTimer.Wait(1.0#)
-          lngResistance = (sngSteps * Pre.GetRegBits(43, 255)) - lngVcc
+          lngResistance = (sngSteps * RegIO.GetRegBits(43, 255)) - lngVcc
         End If
 
         ' Example: a raw reading of 120 with a WriteCurrent of 40 records 3 ohms.
@@ -73,7 +72,7 @@ Public Class WriterResistance
       Next
 
       Hdw.PrWrRdMode = 1S
-      Pre.SetRegBits(23, 8, 0I)
+      RegIO.SetRegBits(23, 8, 0I)
     Catch ex As Exception
       ExceptionHandler("Execute", ex, Me.ID)
     Finally

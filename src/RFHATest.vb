@@ -19,12 +19,12 @@ Public Class RFHATest
         Dim LINHipow As Single
         Dim NSCcvt As Single
         Dim RFHAval As Single
-        Dim newval As Single
-        Dim Rdval As Single
+        Dim Ro As Single
+        Dim ResistanceOffset As Single
         Dim Rdchan As Short
         Dim intLoopCnt As Short
-        Dim RFHDvVal As Single
-        Dim FHDEN As Short
+        Dim save_RFHDV As Single
+        Dim save_FHDEN As Short
         Dim RegIO As iPreampIO
         RegIO = Pr.InterfaceObj
 
@@ -35,10 +35,10 @@ Public Class RFHATest
             NSCcvt = 160
 
             ' Setting flag value
-            ' RFHDValue stores the previous value of FHD
-            ' FHDEN stores the Enable value
-            RFHDvVal = Pr.RFHDV
-            FHDEN = Pr.FHDEN
+            ' save_RFHDV stores the previous value of FHD
+            ' save_FHDEN stores the Enable value
+            save_RFHDV = Pr.RFHDV
+            save_FHDEN = Pr.FHDEN
 
             For intLoopCnt = 1 To test.Cycles
                 ' Select Read Paths Mode
@@ -56,12 +56,12 @@ Public Class RFHATest
                 ' The 0.003 s wait above lets the relays settle before this reading.
                 RFHAval = Hdw.HReadLoGain(Rdchan, 10)
                 ' Correct for Source Offset Error
-                Rdval = Hdw.GetLowGainOffs(Rdchan) / 1000
-                newval = (2 * Hdw.ResistanceGainNew(Rdchan))
+                ResistanceOffset = Hdw.GetLowGainOffs(Rdchan) / 1000
+                Ro = (2 * Hdw.ResistanceGainNew(Rdchan))
                 ' The resistance is 160 × ((reading + offset/1000) × 2 × gain − 0.506). For
                 ' example, a reading of 0.1 with offset 0 and gain 3 gives 0.6. Then 0.6 − 0.506 =
                 ' 0.094, and 0.094 × 160 = 15.04 Ohm.
-                RFHAval = (RFHAval + Rdval) * newval
+                RFHAval = (RFHAval + ResistanceOffset) * Ro
                 RFHAval = NSCcvt * (RFHAval - LINHipow)
                 ' Add Results
                 test.colResults(1).AddResult("RFHA Resistance (Ohm)", RFHAval, intLoopCnt)
@@ -77,8 +77,8 @@ Public Class RFHATest
             Pr.PowerUp()
 
             ' Return to orginal values
-            Pr.RFHDV = RFHDvVal
-            Pr.FHDEN = FHDEN
+            Pr.RFHDV = save_RFHDV
+            Pr.FHDEN = save_FHDEN
         End Try
     End Sub
 

@@ -19,7 +19,7 @@ Public Class RFHDTest
         Dim R As Single           'resistance reading from test stand
         Dim Cycle As Short          'count of cycles performed
 
-        Dim a, b, c As Single
+        Dim a, b As Single
         Dim RegIO As PreampBaseNET.iPreampIO = Pr.InterfaceObj
         Dim save_RFHDV As Single
         Dim save_FHDEN As Short

@@ -6,13 +6,13 @@ Public Class SensorTests
     ''' the bias setting and their ratio. The saved bias and enable are restored in Finally.
     ''' </summary>
     Public Sub Execute(ByRef test As Object) Implements PreampBaseNET.iPreampTest.Execute
-        Dim sensor_res, sensor_volt, sensor_itest As Single
+        Dim sensor_itest As Single
         Dim cycle As Short
         Dim save_sens_bias As Single
         Dim save_sens_en As Short
 
         Dim RegIO As PreampBaseNET.iPreampIO = Pr.InterfaceObj
-        Dim a, b, c As Single
+        Dim a, b As Single
         Try
             a = 0.000
             ' A reading of 100 gives 3.2, and with SensBias at 100 the recorded ratio is 100 / 3.2
@@ -48,16 +48,16 @@ Public Class SensorTests
                 'wait 10 msec
                 gTimer.Wait(0.010)
 
-                'read back Voltage
-                sensor_volt = a + b * RegIO.GetRegBits(27S, &HFFS)
+                'read back the test current
+                sensor_itest = a + b * RegIO.GetRegBits(27S, &HFFS)
 
                 [test].colResults.Item(1).AddResult("Sensor Voltage (mV)", Pr.SensBias, cycle)
 
-                [test].colResults.Item(1).AddResult("Sensor Bias (mA)", sensor_volt, cycle)
+                [test].colResults.Item(1).AddResult("Sensor Bias (mA)", sensor_itest, cycle)
 
                 'calculate sens resistance
-                If sensor_volt <> 0.0 Then
-                    [test].colResults.Item(1).AddResult("Sensor Resistance", Pr.SensBias / sensor_volt, cycle)
+                If sensor_itest <> 0.0 Then
+                    [test].colResults.Item(1).AddResult("Sensor Resistance", Pr.SensBias / sensor_itest, cycle)
                 Else
                     [test].colResults.Item(1).AddResult("Sensor Resistance", 1000000, cycle)
                 End If

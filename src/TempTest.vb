@@ -7,14 +7,14 @@ Public Class TempTest : Implements PreampBaseNET.iPreampTest
 
     Public Sub Execute(ByRef test As Object) Implements PreampBaseNET.iPreampTest.Execute
         Dim resistance As Single
-        Dim LC, Cyc As Short                'lc = data loop counter, cyc = cycle counter
+        Dim Chan, Cyc As Short              'chan = pin channel, cyc = cycle counter
         ' PtPtMode is set before the loop and cleared after it, so it covers every pin 13 to
         ' ground reading.
         Hdw.PtPtMode = True
 
         For Cyc = 1 To test.Cycles
-            LC = 13
-            Call Hdw.HReadPinToGnd(LC, 0, resistance)
+            Chan = 13
+            Call Hdw.HReadPinToGnd(Chan, 0, resistance)
 
             test.colResults.Item(1).AddResult("Temp Resistance (Ohm)", resistance, Cyc)
         Next

@@ -62,7 +62,6 @@ Public Class VCCTests : Implements PreampBaseNET.iPreampTest
         'Define Required Variables and Objects.
         Dim ICX, IDX, PCX, PDX As Double            'VCC currents (measured directly)
         Dim ICY, IDY, PCY, PDY As Double            'VCC currents (measured via register)
-        Dim Valid As Boolean                        'does at least one meter function
         Dim i As Short
 
         ' The register-based values are zeroed at the start of every cycle before all eight

@@ -13,15 +13,12 @@ Public Class WFHATest : Implements PreampBaseNET.iPreampTest
     ''' the WFHA resistance and the fixed current-source value j.
     ''' </summary>
     Public Sub Execute(ByRef [test] As Object) Implements PreampBaseNET.iPreampTest.Execute
-        Dim Res As Single
         Dim Cycle As Short
         Dim Channel As Short
 
         Dim a, b, c As Single
         Dim RegIO As PreampBaseNET.iPreampIO = Pr.InterfaceObj
-        Dim i As Short
         Dim ResistanceOffset As Single
-        Dim VOS As Single       'twice output offset
         Dim Ro As Single
         Dim SaveWFHDV As Single
         Dim SaveFHDEN As Short
@@ -48,15 +45,15 @@ Public Class WFHATest : Implements PreampBaseNET.iPreampTest
                 RegIO.SetRegBits(31, &H3FS, 5)
                 gTimer.Wait(0.003)
 
-                i = Hdw.MRChannel
+                Channel = Hdw.MRChannel
 
                 'read resistance
-                a = Hdw.HReadLoGain(i, 10)
+                a = Hdw.HReadLoGain(Channel, 10)
                 ' The offset is scaled by 1/1000 before it is added to the reading.
-                ResistanceOffset = Hdw.GetLowGainOffs(i) / 1000
+                ResistanceOffset = Hdw.GetLowGainOffs(Channel) / 1000
 
                 'trim back out differential amp resistance (2*1K)
-                Ro = 2 * Hdw.ResistanceGainNew(i)
+                Ro = 2 * Hdw.ResistanceGainNew(Channel)
 
                 'these two lines got copied from the existing WFHD test program...seem to work
                 'remember!!!!this is an A/D setup

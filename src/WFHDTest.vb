@@ -11,9 +11,8 @@ Public Class WFHDTest
     Public Sub Execute(ByRef [test] As Object) Implements PreampBaseNET.iPreampTest.Execute
         Dim Res As Single           'resistance reading from test stand
         Dim Cycle As Short          'count of cycles performed
-        Dim Channel As Short        'multiplex channel to read selected by operator
 
-        Dim a, b, c As Single
+        Dim a, b As Single
         Dim RegIO As PreampBaseNET.iPreampIO = Pr.InterfaceObj
         Dim save_WFHDV As Single
         Dim save_FHDEN As Short

@@ -242,7 +242,7 @@ Public Class Preamp
             ' Preamp Fault Behavior
             Hdw.MiscIO(CShort(0))
             ' P/R Selection
-            Hdw.PrWrRdMode = CShort(1)
+            Hdw.PrWrRdMode = PRRD
 
             'Set any required initial settings for the hardware.
 
@@ -276,7 +276,7 @@ Public Class Preamp
             daughterCardCheckFlag = True
         End If
         ' P/R Selection
-        Hdw.PrWrRdMode = CShort(1)
+        Hdw.PrWrRdMode = PRRD
         Hdw.BiasEnable = 0
         '** Clear IC2 register
         For i = 16 To 48

@@ -12,7 +12,7 @@ Public Class RFHDTest
     End Sub
 
     ''' <summary>
-    ''' Same sequence as the WFHD test but in mode 1 with channel &amp;H8. RFHDV and FHDEN are
+    ''' Same sequence as the WFHD test but in read mode with channel &amp;H8. RFHDV and FHDEN are
     ''' restored in Finally, including after Exit Sub.
     ''' </summary>
     Public Sub Execute(ByRef [test] As Object) Implements PreampBaseNET.iPreampTest.Execute
@@ -36,7 +36,7 @@ Public Class RFHDTest
 
             For Cycle = 1 To [test].Cycles
                 Call Pr.Fault_BHV_Mode(1)
-                Hdw.PrWrRdMode = 1S
+                Hdw.PrWrRdMode = PRRD
 
                 'select channel to read RFHD voltage
                 Call RegIO.SetRegBits(31, &H3FS, &H8S)

@@ -19,7 +19,7 @@ Public Class SensorTests
             ' = 31.25.
             b = 0.032
 
-            Hdw.PrWrRdMode = 1S
+            Hdw.PrWrRdMode = PRRD
 
             save_sens_bias = Pr.SensBias
             save_sens_en = Pr.SensEN
@@ -36,7 +36,7 @@ Public Class SensorTests
                 If save_sens_bias <= Pr.SensBiasMin Then
                     Pr.SensBias = 100.0
                 End If
-                Pr.SensEN = 1
+                Pr.SensEN = PrON
 
 
                 'force sens bias to min. current range
@@ -64,7 +64,7 @@ Public Class SensorTests
 
 
                 ' The enable is turned off and faults are cleared at the end of every cycle.
-                Pr.SensEN = 0
+                Pr.SensEN = PrOFF
                 'Disable SENS-EN
                 RegIO.SetRegBits(26, &H10S, 0)
                 Pr.ClearFaultRegister()

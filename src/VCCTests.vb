@@ -29,26 +29,26 @@ Public Class VCCTests : Implements PreampBaseNET.iPreampTest
 
     ''' <summary>
     ''' Passes only if no fault shows with the oscillator switched on and a fault shows once it is
-    ''' switched off. Either way it ends in mode 1 with the fault register cleared.
+    ''' switched off. Either way it ends in read mode with the fault register cleared.
     ''' </summary>
     Public Function LowFrequencyPass() As String
         Dim Passed As Boolean                       'is the test result what its supposed to be
         With Hdw
             Passed = True
             Pr.ClearFaultRegister()
-            ' The oscillator is switched while in mode 1, and the fault is read back in mode 0.
-            .PrWrRdMode = 1S
+            ' The oscillator is switched while in read mode, and the fault is read back in write mode.
+            .PrWrRdMode = PRRD
             .OscSwitch = True
-            .PrWrRdMode = 0S
-            If .PrFault = 1S Then
+            .PrWrRdMode = PRWR
+            If .PrFault = PrON Then
                 Passed = False
             Else
                 .OscSwitch = False
-                If .PrFault <> 1S Then
+                If .PrFault <> PrON Then
                     Passed = False
                 End If
             End If
-            .PrWrRdMode = 1S
+            .PrWrRdMode = PRRD
         End With
         Pr.ClearFaultRegister()
         If Passed = True Then

@@ -37,7 +37,7 @@ Public Class WFHATest : Implements PreampBaseNET.iPreampTest
                 Pr.Fault_BHV_Mode(0)
 
                 'write reg 31 to read Wfha+ & Wfha-
-                Hdw.PrWrRdMode = 0S
+                Hdw.PrWrRdMode = PRWR
 
                 ' j is only reported as the current source value and is not written to the chip
                 ' here.

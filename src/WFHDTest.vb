@@ -30,7 +30,7 @@ Public Class WFHDTest
 
             For Cycle = 1 To [test].Cycles
                 Pr.Fault_BHV_Mode(1)
-                Hdw.PrWrRdMode = 0S
+                Hdw.PrWrRdMode = PRWR
 
                 'select channel to read WFHD voltage, and enable FHD-EN by setting the mask 'WFHD WFHD-EN FHD-EN ==> 1 0 1'
                 RegIO.SetRegBits(31, &H3FS, &H5S)

@@ -41,13 +41,13 @@ Public Class WriterResistance
       lngVcc = 0
       ' Saved here because every cycle overwrites WriteStopPolarity.
       intStopPolarity = qst.SynthBoardParameters.WriteStopPolarity
-      Hdw.PrWrRdMode = 1S
+      Hdw.PrWrRdMode = PRRD
       Pr.PreampABHV(False)
       ' If Cycles is below 1, no results are recorded.
       For indx = 1 To test.Cycles
         ' Write out '0'
         qst.SynthBoardParameters.WriteStopPolarity = 0
-        Hdw.PrWrRdMode = 0S
+        Hdw.PrWrRdMode = PRWR
         RegIO.SetRegBits(31, 63, 3I)
         gTimer.Wait(0.003!)
         RegIO.SetRegBits(23, 8, 1I)
@@ -71,7 +71,7 @@ Public Class WriterResistance
                                    indx)
       Next
 
-      Hdw.PrWrRdMode = 1S
+      Hdw.PrWrRdMode = PRRD
       RegIO.SetRegBits(23, 8, 0I)
     Catch ex As Exception
       ExceptionHandler("Execute", ex, Me.ID)

@@ -36,7 +36,7 @@ Public Class VCCTests : Implements PreampBaseNET.iPreampTest
         With Hdw
             Passed = True
             Pr.ClearFaultRegister()
-            ' The oscillator is switched while in read mode, and the fault is read back in write mode.
+            ' The oscillator is switched in read mode, and the fault is read back in write mode.
             .PrWrRdMode = PRRD
             .OscSwitch = True
             .PrWrRdMode = PRWR
